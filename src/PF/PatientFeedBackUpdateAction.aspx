@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" Inherits="PF_PatientFeedBackUpdateAction" CodeFile="PatientFeedBackUpdateAction.aspx.vb" %>
+<%@ Page Language="VB" AutoEventWireup="false" Inherits="PF_PatientFeedBackUpdateAction" CodeBehind="PatientFeedBackUpdateAction.aspx.vb" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 <html xmlns="http://www.w3.org/1999/xhtml">
@@ -11,6 +11,10 @@
     <link href="../css/NSStyle.css" rel="stylesheet" type="text/css" />
     <link rel="stylesheet" type="text/css" href="../jqueryui/css/stickytooltip.css" />
     <link rel="stylesheet" type="text/css" href="../jqueryui/css/stickytooltip.css" />
+    <link href="../scripts/jquery-ui/dist/themes/base/jquery-ui.min.css" rel="stylesheet" type="text/css" />
+    <script src="../scripts/jquery/dist/jquery.min.js" type="text/javascript"></script>
+    <script src="../scripts/jquery-ui/dist/jquery-ui.min.js" type="text/javascript"></script>
+    <script src="PatientFeedBackUpdateAction.js" type="text/javascript"></script>
     <%: Request("verify") %>
     <%: Request("verify") %>
     <%: Request("actreq") %>
@@ -167,8 +171,6 @@
                                         </td>
                                     </tr>
                                 </table>
-                            </div>
-                        </div>
                         
                         <div style="width: 5%; float: left; height: 20px">
                         </div>
@@ -328,8 +330,6 @@
                             <asp:Label ID="lblPSI" runat="server"></asp:Label></label>
                         <asp:Label ID="lblMaxCreditLimit" runat="server" Style="font-weight: bold"></asp:Label>
                     </div>
-                </div>
-                </div>
             </ContentTemplate>
             <Triggers>
                 <asp:AsyncPostBackTrigger ControlID="btnSave" EventName="Click" />

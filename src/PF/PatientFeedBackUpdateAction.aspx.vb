@@ -379,19 +379,19 @@ Public Class PF_PatientFeedBackUpdateAction
                     Dim x As String = ""
                     x = _pfBll.GetFeedBackCount(" WHERE PFB_SLNO='" & hdnFBSlNo.Value.Replace("'", "''") & "' AND (PFB_CLOSED='Y' OR PFB_CANCELED='Y') ")
                     If x = "0" Then
-                        RunScript("$('#btnSave').prop('disabled',false);", False)
-                        RunScript("$('#btnPrint').prop('disabled',false);", False)
+                        RunScript("$('#btnSave').prop('disabled',false);", True)
+                        RunScript("$('#btnPrint').prop('disabled',false);", True)
                         RunScript("$('#btnSave').prop('btnSaveAndPrint',false);", False)
                     Else
-                        RunScript("$('#btnSave').prop('disabled',true);", False)
-                        RunScript("$('#btnPrint').prop('disabled',false);", False)
+                        RunScript("$('#btnSave').prop('disabled',true);", True)
+                        RunScript("$('#btnPrint').prop('disabled',false);", True)
                         RunScript("$('#btnSave').prop('btnSaveAndPrint',false);", False)
                     End If
 
                     If hdnVerify.Value = "Y" And (Not hdnScreen.Value = "ActionList") Then
 
-                        RunScript("$('#btnSave').prop('disabled',true);", False)
-                        RunScript("$('#btnPrint').prop('disabled',true);", False)
+                        RunScript("$('#btnSave').prop('disabled',true);", True)
+                        RunScript("$('#btnPrint').prop('disabled',true);", True)
                         RunScript("$('#btnSave').prop('btnSaveAndPrint',false);", False)
 
                         For textt As Integer = 0 To (grdOptions.Rows.Count - 1)
@@ -422,37 +422,6 @@ Public Class PF_PatientFeedBackUpdateAction
                     Else
                         btnSave.Enabled = True
                         btnSaveAndPrint.Enabled = True
-
-                        For texte As Integer = 0 To (grdOptions.Rows.Count - 1)
-                            CType(grdOptions.Rows(texte).FindControl("txtRemarks"), TextBox).Enabled = True
-                        Next
-                        For chk As Integer = 0 To (grdOptions.Rows.Count - 1)
-                            CType(grdOptions.Rows(chk).FindControl("chkActionReq"), CheckBox).Enabled = True
-                        Next
-                        For chk5 As Integer = 0 To (grdOptions.Rows.Count - 1)
-                            CType(grdOptions.Rows(chk5).FindControl("chk5"), CheckBox).Enabled = True
-                        Next
-                        For chk4 As Integer = 0 To (grdOptions.Rows.Count - 1)
-                            CType(grdOptions.Rows(chk4).FindControl("chk4"), CheckBox).Enabled = True
-                        Next
-                        For chk3 As Integer = 0 To (grdOptions.Rows.Count - 1)
-                            CType(grdOptions.Rows(chk3).FindControl("chk3"), CheckBox).Enabled = True
-                        Next
-
-
-                        For chk2 As Integer = 0 To (grdOptions.Rows.Count - 1)
-                            CType(grdOptions.Rows(chk2).FindControl("chk2"), CheckBox).Enabled = True
-                        Next
-
-                        For chk1 As Integer = 0 To (grdOptions.Rows.Count - 1)
-                            CType(grdOptions.Rows(chk1).FindControl("chk1"), CheckBox).Enabled = True
-                        Next
-
-                        For chk0 As Integer = 0 To (grdOptions.Rows.Count - 1)
-                            CType(grdOptions.Rows(chk0).FindControl("chk0"), CheckBox).Enabled = True
-                        Next
-
-
                     End If
                 End If
             Else
