@@ -8,7 +8,7 @@
             Session("UserCode") = Request("UserCode")
             Session("UserName") = Request("UserName")
             Session("HoCode") = Request("HoCode")
-            Response.Redirect(If(Request("ReturnUrl"), "~/"))
+            If Request("ReturnUrl") <> "" Then Response.Redirect(Request("ReturnUrl"))
         End If
     End Sub
 </script>
