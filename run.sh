@@ -12,7 +12,6 @@ psql_admin() { su postgres -c "psql -v ON_ERROR_STOP=1 -q $*"; }
 
 # make_db NAME: creates the role cas and the database NAME from the schema and the sample data
 make_db() {
-    pg_ctlcluster 15 main start 2>/dev/null || true
     [ "$(psql_admin "-tAc \"SELECT 1 FROM pg_roles WHERE rolname='cas'\"")" = 1 ] ||
         psql_admin "-c \"CREATE ROLE cas LOGIN PASSWORD 'cas'\""
     psql_admin "-c 'CREATE DATABASE $1 OWNER cas'"
@@ -42,9 +41,9 @@ serve() {
     return 1
 }
 
+pg_ctlcluster 15 main start 2>/dev/null || true
 case "$mode" in
 serve)
-    pg_ctlcluster 15 main start 2>/dev/null || true
     [ "$(psql_admin "-tAc \"SELECT 1 FROM pg_database WHERE datname='cas'\"")" = 1 ] || make_db cas
     dotnet build "$root/src/App.vbproj"
     serve "${PORT:-8080}" cas
@@ -52,7 +51,6 @@ serve)
     wait
     ;;
 test)
-    pg_ctlcluster 15 main start 2>/dev/null || true
     psql_admin "-c 'DROP DATABASE IF EXISTS cas_test'"
     make_db cas_test
     dotnet build "$root/tests/Tests.vbproj"

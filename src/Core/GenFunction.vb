@@ -21,14 +21,10 @@ Namespace Cylaza.Sysatro.CAS.Core
         ''' <summary>
         ''' reads text written in exactly the given format into dtDate; text that doesn't fit leaves dtDate as it was
         ''' </summary>
-        Public Function ConvertToDate(ByVal text As String, ByRef dtDate As Date, ByVal format As String) As Boolean
+        Public Sub ConvertToDate(ByVal text As String, ByRef dtDate As Date, ByVal format As String)
             Dim parsed As Date
-            If Date.TryParseExact(text, format, CultureInfo.InvariantCulture, DateTimeStyles.None, parsed) Then
-                dtDate = parsed
-                Return True
-            End If
-            Return False
-        End Function
+            If Date.TryParseExact(text, format, CultureInfo.InvariantCulture, DateTimeStyles.None, parsed) Then dtDate = parsed
+        End Sub
 
         ''' <summary>
         ''' appends the time, the message and the exception to App_Data/ErrorLog.txt
