@@ -21,12 +21,12 @@ make_db() {
 
 # serve PORT DATABASE: serves the site in the background until this script ends
 serve() {
-    run=$(mktemp -d)
+    run=$(mktemp -d) fcgi=$(($1 + 1000))
     chmod 755 "$run"   # nginx's workers keep request bodies there
     cp "$root/stubs/Login.aspx" "$root/src/Login.aspx"
-    sed -e "s|@RUN@|$run|g" -e "s|@ROOT@|$root|g" -e "s|@PORT@|$1|g" -e "s|@FCGI@|$(($1 + 1000))|g" \
+    sed -e "s|@RUN@|$run|g" -e "s|@ROOT@|$root|g" -e "s|@PORT@|$1|g" -e "s|@FCGI@|$fcgi|g" \
         "$root/stubs/nginx.conf" > "$run/nginx.conf"
-    CAS_DATABASE=$2 fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:$(($1 + 1000)) \
+    CAS_DATABASE=$2 fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:$fcgi \
         > "$run/mono.log" 2>&1 &
     pids="$!"
     nginx -c "$run/nginx.conf" &
