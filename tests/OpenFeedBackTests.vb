@@ -78,12 +78,15 @@ Public Class OpenFeedBackTests
         Assert.Contains("disabled", Site.RowTag(html, 0, "chkActionReq"))
         Assert.Contains("$(document).ready(function() {   $('#btnSave').prop('disabled',true);});", html)
         Assert.Contains("$(document).ready(function() {   $('#btnPrint').prop('disabled',true);});", html)
+        Assert.Contains("$(document).ready(function() {   $('#btnSaveAndPrint').prop('disabled',true);});", html)
     End Sub
 
     <Fact>
     Public Sub ClosedOrCancelledFeedBackCannotBeSaved()
         Site.Reset("UPDATE pfeedback SET pfb_canceled = 'Y' WHERE pfb_slno = 'FB0001';")
-        Assert.Contains("$('#btnSave').prop('disabled',true);", Site.SignedIn("U1").Open(Site.InPatient))
+        Dim html As String = Site.SignedIn("U1").Open(Site.InPatient)
+        Assert.Contains("$('#btnSave').prop('disabled',true);", html)
+        Assert.Contains("$('#btnSaveAndPrint').prop('disabled',true);", html)
         Dim bll As New PatientFeedBackBLL
         Assert.Equal("1", bll.GetFeedBackCount(" WHERE PFB_SLNO='FB0001' AND (PFB_CLOSED='Y' OR PFB_CANCELED='Y') "))
         Assert.Equal("0", bll.GetFeedBackCount(" WHERE PFB_SLNO='FB0002' AND (PFB_CLOSED='Y' OR PFB_CANCELED='Y') "))

@@ -381,18 +381,18 @@ Public Class PF_PatientFeedBackUpdateAction
                     If x = "0" Then
                         RunScript("$('#btnSave').prop('disabled',false);", True)
                         RunScript("$('#btnPrint').prop('disabled',false);", True)
-                        RunScript("$('#btnSave').prop('btnSaveAndPrint',false);", False)
+                        RunScript("$('#btnSaveAndPrint').prop('disabled',false);", True)
                     Else
                         RunScript("$('#btnSave').prop('disabled',true);", True)
                         RunScript("$('#btnPrint').prop('disabled',false);", True)
-                        RunScript("$('#btnSave').prop('btnSaveAndPrint',false);", False)
+                        RunScript("$('#btnSaveAndPrint').prop('disabled',true);", True)
                     End If
 
                     If hdnVerify.Value = "Y" And (Not hdnScreen.Value = "ActionList") Then
 
                         RunScript("$('#btnSave').prop('disabled',true);", True)
                         RunScript("$('#btnPrint').prop('disabled',true);", True)
-                        RunScript("$('#btnSave').prop('btnSaveAndPrint',false);", False)
+                        RunScript("$('#btnSaveAndPrint').prop('disabled',true);", True)
 
                         For textt As Integer = 0 To (grdOptions.Rows.Count - 1)
                             CType(grdOptions.Rows(textt).FindControl("txtRemarks"), TextBox).Enabled = False
@@ -570,7 +570,7 @@ Public Class PF_PatientFeedBackUpdateAction
             End If
         Catch ex As Exception
             objGen.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
-            Return False
+            Throw
         End Try
     End Function
 
