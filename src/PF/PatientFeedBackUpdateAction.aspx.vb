@@ -143,7 +143,6 @@ Public Class PF_PatientFeedBackUpdateAction
     Public Function loadrank() As Boolean
         Try
             'variable Declaration
-            Dim rankdto As New PFeedBackRankDto
             Dim str As String = ""
             Dim i As Integer = 0
             str = "<span class='RankCss'>Rank </span>"
@@ -160,7 +159,6 @@ Public Class PF_PatientFeedBackUpdateAction
                     End If
 
                 Next
-                i = 0
                 For Each ro As DataRow In _dt.Select("", "PFN_VALUE")
 
                     If ro("PFN_VALUE").ToString() = "0" Then
@@ -256,9 +254,6 @@ Public Class PF_PatientFeedBackUpdateAction
         sethosp = setBll.GetHospitalSettings
         Try
             'variable Declaration
-            Dim i, j As Int16
-            j = 0
-            i = 0
             Dim Patienttype As String = ""
             If (hdnIpNo.Value <> "") Then
                 Patienttype = "I"
@@ -465,7 +460,6 @@ Public Class PF_PatientFeedBackUpdateAction
         Dim PSI As Double = 0
         Dim PsiStatus As Boolean
         Dim pfSlno As String = ""
-        Dim i As Integer = 0
         Dim cbk As CheckBox
         Dim rankcount As Integer
         Try
@@ -526,7 +520,6 @@ Public Class PF_PatientFeedBackUpdateAction
                         End If
                     Else
                         pfdetdto.AnswerValue = -1
-                        i = i + 1
                     End If
 
 
@@ -775,12 +768,6 @@ Public Class PF_PatientFeedBackUpdateAction
     Private Sub Checkrightsverify()
 
         Dim dt As New DataTable
-        Dim obj2 As New MRDBLL
-        Dim temp As String = ""
-        Dim qcnt As Integer = 0
-        Dim cnt_temp1 As Integer = 0
-        Dim cnt_temp2 As Integer = 0
-        Dim strData As String = ""
 
 
         Dim ObjBll As New MenuBLL
