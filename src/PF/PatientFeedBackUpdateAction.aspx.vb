@@ -371,9 +371,8 @@ Public Class PF_PatientFeedBackUpdateAction
                         hdnVerify.Value = "N"
                         chkStatus.Checked = False
                     End If
-                    Dim x As String = ""
-                    x = _pfBll.GetFeedBackCount(" WHERE PFB_SLNO='" & hdnFBSlNo.Value.Replace("'", "''") & "' AND (PFB_CLOSED='Y' OR PFB_CANCELED='Y') ")
-                    If x = "0" Then
+                    Dim closedOrCancelledCount As String = _pfBll.GetFeedBackCount(" WHERE PFB_SLNO='" & hdnFBSlNo.Value.Replace("'", "''") & "' AND (PFB_CLOSED='Y' OR PFB_CANCELED='Y') ")
+                    If closedOrCancelledCount = "0" Then
                         RunScript("$('#btnSave').prop('disabled',false);", True)
                         RunScript("$('#btnPrint').prop('disabled',false);", True)
                         RunScript("$('#btnSaveAndPrint').prop('disabled',false);", True)
