@@ -529,7 +529,7 @@ Public Class PF_PatientFeedBackUpdateAction
                         pfSlno = pfSlno + grdOptions.DataKeys(p).Values(1).ToString()
                     End If
 
-                    _pfDto.listitems = pfSlno.ToString
+                    _pfDto.listitems = pfSlno
 
                     pfdetdto.GroupId = grdOptions.DataKeys(p).Values(2).ToString()
                     pfdetdto.SubGroupId = grdOptions.DataKeys(p).Values(3).ToString()
